@@ -1560,9 +1560,9 @@ Public Class clsMatchingTemplate
                     parkingNo = parkingNo & IIf(parkingNo <> "", " ", "").ToString
                     parkingNo = parkingNo & "車高 " & Val(dr.Item("車高").ToString) & "cm"
                 End If
-                If Val(dr.Item("車高").ToString) > 0 Then
+                If Val(dr.Item("重量").ToString) > 0 Then
                     parkingNo = parkingNo & IIf(parkingNo <> "", " ", "").ToString
-                    parkingNo = parkingNo & "重量 " & Val(dr.Item("車高").ToString) & "ｔ"
+                    parkingNo = parkingNo & "重量 " & Val(dr.Item("重量").ToString) & "ｔ"
                 End If
 
                 strGet = IIf(parkingNo = "", "---", parkingNo).ToString
@@ -2313,7 +2313,7 @@ Public Class clsMatchingTemplate
         Else
             lngMaisu = 1
         End If
-        lngMadoriNo = CInt(MadoriNum.ToString.Substring(MadoriNum.ToString.Length - 2, 2))
+        lngMadoriNo = CInt(Right(MadoriNum.ToString, 2))
 
         Dr = cSendData.DtMadori.Select("間取番号 = " & lngMadoriNo)
 
