@@ -528,7 +528,7 @@ ReplaceKey_Exit:
 						If blnPrevInstance = False Then
 							If Trim(mastRow.Item("固定キー定義").ToString) <> "" Then
 								' The definition is expanded by a fresh instance that receives
-								' only cLog, cIniString and cSendData. CustRow, SelectBukkenNo and
+								' only cLog, cIniString, cSendData and CustRow. SelectBukkenNo and
 								' the count caches are not copied, and its ReplaceKey runs with
 								' blnPrevInstance False.
 								Using clsFixedKey As New clsFixedKey
@@ -536,6 +536,7 @@ ReplaceKey_Exit:
 										clsFixedKey.cLog = cLog
 										clsFixedKey.cIniString = cIniString
 										clsFixedKey.cSendData = cSendData
+										clsFixedKey.CustRow = CustRow
 										rtn_str = clsFixedKey.ReplaceKey(mastRow.Item("固定キー定義").ToString)
 									Catch oExcept As Exception
 										cLog.WriteLog("【GetFixedKeyMast】" + oExcept.Message.ToString)
@@ -664,12 +665,14 @@ GetFixedKeyMast_Exit:
 				ElseIf strItem = "Nothing" Then
 					strItem = ""
 				End If
-				arrNum(lngCount) = strItem
+				' A key found in neither mode counts as 0.
+				arrNum(lngCount) = IIf(strItem = "", "0", strItem).ToString
 			End If
 		Next
 		lngRet = CType(arrNum(0), Long)
 
-		For lngCount = 0 To UBound(arrNum)
+		' A trailing ＋ or － has no operand and is skipped.
+		For lngCount = 0 To UBound(arrNum) - 1
 			If arrNum(lngCount) = "＋" Then
 				lngRet += CType(arrNum(lngCount + 1), Long)
 			ElseIf arrNum(lngCount) = "－" Then

@@ -483,7 +483,7 @@ Public Class clsMatchingTemplate
                 Case FIXED_KEY_INDEX.ENUM_KEY_TOU_HEADER
                     If MailType = 1 Then
                         strFixed = FIXED_KEY_TOU_HEADER
-                        strTemp = "<TH" & " align=" & """" & "middle" & """" & ">" & "<FONT" & " color=" & """" & cIniString.Config.EkiTitleFont & """" & " size=" & """" & "2" & """" & ">" & "関連物件" & "</FONT></TH>"
+                        strTemp = "<TH" & " align=" & """" & "middle" & """" & ">" & "<FONT" & " color=" & """" & "#" & cIniString.Config.EkiTitleFont & """" & " size=" & """" & "2" & """" & ">" & "関連物件" & "</FONT></TH>"
                     End If
 
 

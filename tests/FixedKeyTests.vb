@@ -51,13 +51,14 @@ Public Class FixedKeyTests
 			"INSERT INTO 固定キーマスタ VALUES (0, '[[ %公開中% ]]', 'SELECT 物件番号 FROM T_取扱物件 WHERE HP公開=True')",
 			"INSERT INTO 固定キーマスタ VALUES (0, '[[ %全件% ]]', 'SELECT 物件番号 FROM T_取扱物件')",
 			"INSERT INTO 固定キーマスタ VALUES (1, '[[ %合計% ]]', '[[ %公開中% ]]　＋　[[ %全件% ]]')",
-			"INSERT INTO 固定キーマスタ VALUES (2, '[[ %署名% ]]', '[[ %会社名% ]] TEL [[ %TEL% ]]')")
+			"INSERT INTO 固定キーマスタ VALUES (2, '[[ %署名% ]]', '[[ %会社名% ]] TEL [[ %TEL% ]]')",
+			"INSERT INTO 固定キーマスタ VALUES (2, '[[ %宛名% ]]', '[[ %顧客名% ]]様')")
 		host.Execute("UPDATE T_取扱物件 SET HP公開=0 WHERE 物件番号=3")
 		host.IniString.Config.Company = "テスト不動産"
 		host.IniString.Config.Tel = "03-1111-2222"
 
-		Assert.Equal("公開2件 計5件 テスト不動産 TEL 03-1111-2222",
-			host.FixedKey().ReplaceKey("公開[[ %公開中% ]]件 計[[ %合計% ]]件 [[ %署名% ]]"))
+		Assert.Equal("公開2件 計5件 テスト不動産 TEL 03-1111-2222 山田 太郎様",
+			host.FixedKey().ReplaceKey("公開[[ %公開中% ]]件 計[[ %合計% ]]件 [[ %署名% ]] [[ %宛名% ]]"))
 	End Sub
 
 	<Fact>

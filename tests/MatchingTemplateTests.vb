@@ -77,7 +77,7 @@ Public Class MatchingTemplateTests
 			"<TABLE border=""1"">",
 			"<TR bgcolor=""#000080"">" & String.Format(header, "物件番号") & String.Format(header, "沿線") & String.Format(header, "駅") & String.Format(header, "賃料") &
 				"<TH align=""middle""><FONT color=""#FFFFFF"" size=""2"">詳細</FONT></TH><TH align=""middle""><FONT color=""#FFFFFF"" size=""2"">詳細</FONT></TH>" &
-				"<TH align=""middle""><FONT color=""#FFFFFF"" size=""2"">スマートフォン</FONT></TH><TH align=""middle""><FONT color=""FFFFFF"" size=""2"">関連物件</FONT></TH></TR>",
+				"<TH align=""middle""><FONT color=""#FFFFFF"" size=""2"">スマートフォン</FONT></TH><TH align=""middle""><FONT color=""#FFFFFF"" size=""2"">関連物件</FONT></TH></TR>",
 			"<TR bgcolor=""#FFFFFF"">" & String.Format(cell, "000000", "12345") & String.Format(cell, "000000", "山手線") & String.Format(cell, "000000", "渋谷") & String.Format(cell, "000000", "80,000円") &
 				String.Format(link, "http://example.jp/syousai/2/12345ssi.html") & String.Format(link, """http://example.jp/dyn?no=12345""") &
 				String.Format(link, """http://example.jp/smf?no=12345""") & String.Format(link, "http://example.jp/g/syousai/7dat.html") & "</TR>",
