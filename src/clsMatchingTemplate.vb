@@ -25,7 +25,7 @@ Public Class clsMatchingTemplate
         ''' </summary>
         KEY_INDEX_START = -1
         ENUM_KEY_TITLE = 0
-        ENUM_KEY_REQEST = 1
+        ENUM_KEY_REQUEST = 1
         ENUM_KEY_PARTS = 2
         ENUM_KEY_PARTS_HEADBACK_COLOR = 3
         ENUM_KEY_PARTS_BACK_COLOR = 4
@@ -108,7 +108,7 @@ Public Class clsMatchingTemplate
 
     '固定キー(PC・携帯・ドラフト)
     Private Const FIXED_KEY_TITLE As String = "[[ %物件情報タイトル% ]]"
-    Private Const FIXED_KEY_REQEST As String = "[[ %希望条件% ]]"
+    Private Const FIXED_KEY_REQUEST As String = "[[ %希望条件% ]]"
     Private Const FIXED_KEY_PARTS As String = "[[ %物件情報% ]]"
     Private Const FIXED_KEY_PARTS_HEADBACK_COLOR As String = "[[ %物件情報ヘッダ背景色% ]]"
     Private Const FIXED_KEY_PARTS_BACK_COLOR As String = "[[ %物件情報背景色% ]]"
@@ -136,7 +136,7 @@ Public Class clsMatchingTemplate
     Private Const FIXED_KEY_SMF_HEADER As String = "[[ %スマートフォンリンクヘッダ% ]]"
     Private Const FIXED_KEY_SMF_LINK As String = "[[ %スマートフォンリンク% ]]"
     Private Const FIXED_KEY_ADDRESS As String = "[[ %住所1+2% ]]"
-    Private Const FIXED_KEY_NEARFACILIITIES As String = "[[ %最寄施設% ]]"
+    Private Const FIXED_KEY_NEARFACILITIES As String = "[[ %最寄施設% ]]"
     Private Const FIXED_KEY_LAYOUT As String = "[[ %間取内容% ]]"
     Private Const FIXED_KEY_BEFOREPAY As String = "[[ %変更前賃料% ]]"
     Private Const FIXED_KEY_DELIVERY As String = "[[ %引渡時期年月% ]]"
@@ -378,11 +378,11 @@ Public Class clsMatchingTemplate
                     strFixed = FIXED_KEY_TITLE
 
                     '希望条件部分の挿入キー
-                Case FIXED_KEY_INDEX.ENUM_KEY_REQEST
+                Case FIXED_KEY_INDEX.ENUM_KEY_REQUEST
                     ' The request block key is only removed here. Request data is filled
                     ' separately through GetKibouData.
                     strTemp = ""
-                    strFixed = FIXED_KEY_REQEST
+                    strFixed = FIXED_KEY_REQUEST
 
                     '物件情報部分の挿入キー
                 Case FIXED_KEY_INDEX.ENUM_KEY_PARTS
@@ -459,7 +459,7 @@ Public Class clsMatchingTemplate
                     '詳細リンクヘッダー名置き換え文字列取得
                 Case FIXED_KEY_INDEX.ENUM_KEY_SYOUSAI_HEADER
                     ' For text mail strFixed stays empty, so this key survives the pass. It is
-                    ' then erased by RePlaceDaedFixedKey at the end.
+                    ' then erased by ReplaceDeadFixedKey at the end.
                     If MailType = 1 Then
                         strFixed = FIXED_KEY_SYOUSAI_HEADER
                         strTemp = "<TH" & " align=" & """" & "middle" & """" & ">" & "<FONT" & " color=" & """" & "#" & cIniString.Config.EkiTitleFont & """" & " size=" & """" & "2" & """" & ">" & "詳細" & "</FONT></TH>"
@@ -500,7 +500,7 @@ Public Class clsMatchingTemplate
 
         ' Blanks every key not handled above, including request keys numbered above
         ' KEY_INDEX_MIDDLE and keys with no Case.
-        TextTemplate = RePlaceDaedFixedKey(TextTemplate)
+        TextTemplate = ReplaceDeadFixedKey(TextTemplate)
 
         Return TextTemplate
 
@@ -510,7 +510,7 @@ Public Class clsMatchingTemplate
     ''' Removes every remaining "[[ % % ]]" key from buf. As a side effect it replaces m_MatchKey
     ''' with the keys found in buf. Text with no keys is returned unchanged.
     ''' </summary>
-    Private Function RePlaceDaedFixedKey(ByVal buf As String) As String
+    Private Function ReplaceDeadFixedKey(ByVal buf As String) As String
         Dim i As Integer
         '**************************************
         'まだ「取込物件を元に置き換えられそうなキー」が残ってるなら
@@ -975,7 +975,7 @@ Public Class clsMatchingTemplate
         Loop Until i > FIXED_KEY_INDEX.KEY_INDEX_END
 
         ' Blanks any key with no Case in this range.
-        Buf = RePlaceDaedFixedKey(Buf)
+        Buf = ReplaceDeadFixedKey(Buf)
 
         Return Buf
 
@@ -1280,7 +1280,7 @@ Public Class clsMatchingTemplate
                 End If
             Next
 
-            Buf = RePlaceDaedFixedKey(Buf)
+            Buf = ReplaceDeadFixedKey(Buf)
             Return Buf
         Catch ex As Exception
             cLog.WriteLog("【GetBukkenFieldData】" & ex.Message.ToString)
@@ -1488,7 +1488,7 @@ Public Class clsMatchingTemplate
                     strGet = IIf(dr.Item("バス停種別").ToString <> "", dr.Item("バス停種別").ToString, "最寄").ToString
                 End If
 
-            Case FIXED_KEY_NEARFACILIITIES
+            Case FIXED_KEY_NEARFACILITIES
                 ' Combines stop name, means and time, then the distance. For example, stop 駅前,
                 ' means 徒歩, 5 minutes and 300 gives "駅前より徒歩５分 300m".
                 ekiburl = Trim(dr.Item("バス停名").ToString)
