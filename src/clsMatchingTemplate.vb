@@ -1078,21 +1078,20 @@ Public Class clsMatchingTemplate
     Private Function GetFixedKeyFromText(ByVal strText As String) As Boolean
         ' Stores every "[[ % % ]]" key in strText into m_MatchKey, in order and with duplicates.
         ' When nothing matches, m_MatchKey is left as Nothing.
-        Dim IkutsuMatch As Boolean = False
-        Dim FixedKeyMin As Integer
-        Dim matchl As Match
+        Dim blnMatch As Boolean = False
+        Dim intCur As Integer
+        Dim match As Match
         Dim matches As MatchCollection
-        Dim FIXED_KEY_START As String
+        Dim strPattern As String
 
         m_MatchKey = Nothing
 
-        '変換専用固定キーの開始文字列
-        FIXED_KEY_START = "\[\[ \%.*?\% \]\]"
-        m_MatchKey = Nothing
+        '変換専用固定キーの正規表現
+        strPattern = "\[\[ \%.*?\% \]\]"
 
         ' The lazy ".*?" makes adjacent keys match separately, so "[[ %A% ]][[ %B% ]]" gives two
         ' keys. Because "." does not match a newline, a key cannot span lines.
-        Dim re As New Regex(FIXED_KEY_START, RegexOptions.IgnoreCase Or RegexOptions.Multiline)
+        Dim re As New Regex(strPattern, RegexOptions.IgnoreCase Or RegexOptions.Multiline)
 
 
         Try
@@ -1103,23 +1102,23 @@ Public Class clsMatchingTemplate
                     '*****************************************************************
                     matches = re.Matches(strText)
 
-                    For Each matchl In matches
+                    For Each match In matches
 
                         If m_MatchKey Is Nothing Then
-                            FixedKeyMin = 0
+                            intCur = 0
                         Else
-                            FixedKeyMin = UBound(m_MatchKey) + 1
+                            intCur = UBound(m_MatchKey) + 1
                         End If
 
-                        ReDim Preserve m_MatchKey(FixedKeyMin)
-                        m_MatchKey(FixedKeyMin) = matchl.Value
+                        ReDim Preserve m_MatchKey(intCur)
+                        m_MatchKey(intCur) = match.Value
                     Next
 
 
                     matches = Nothing
-                    matchl = Nothing
+                    match = Nothing
 
-                    IkutsuMatch = True
+                    blnMatch = True
                 End If
             End With
         Catch ex As Exception
@@ -1129,7 +1128,7 @@ Public Class clsMatchingTemplate
             re = Nothing
         End Try
 
-        Return IkutsuMatch
+        Return blnMatch
     End Function
 
     ''' <summary>
@@ -1143,23 +1142,23 @@ Public Class clsMatchingTemplate
 
         ' Uses the same pattern as GetFixedKeyFromText but leaves m_MatchKey untouched. This lets
         ' the replacement loops test for keys without losing the key list.
-        Dim IkutsuMatch As Boolean = False
-        Dim FIXED_KEY_START As String
+        Dim blnMatch As Boolean = False
+        Dim strPattern As String
 
-        '変換専用固定キーの開始文字列
-        FIXED_KEY_START = "\[\[ \%.*?\% \]\]"
+        '変換専用固定キーの正規表現
+        strPattern = "\[\[ \%.*?\% \]\]"
 
-        Dim re As New Regex(FIXED_KEY_START, RegexOptions.IgnoreCase Or RegexOptions.Multiline)
+        Dim re As New Regex(strPattern, RegexOptions.IgnoreCase Or RegexOptions.Multiline)
 
         With re
             If .IsMatch(strText) Then
-                IkutsuMatch = True
+                blnMatch = True
             End If
         End With
 
         re = Nothing
 
-        Return IkutsuMatch
+        Return blnMatch
 
     End Function
 
