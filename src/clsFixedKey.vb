@@ -243,7 +243,7 @@ Public Class clsFixedKey
 			Optional ByVal intSelectKey As FIXED_KEY_INDEX = FIXED_KEY_INDEX.KEY_INDEX_START, _
 			Optional ByVal blnPrevInstance As Boolean = False, _
 			Optional ByVal BukkenNum As String = "") As String
-		Dim lngBukkenCount As Integer
+		Dim intIndex As Integer
 		Dim strKey As String
 		Dim strValue As String
 		Dim strRet As String
@@ -262,7 +262,7 @@ Public Class clsFixedKey
 		Else
 			strRetText = strText
 			'「固定キー」を含む場合
-			For lngBukkenCount = 0 To FIXED_KEY_INDEX.KEY_INDEX_FREE_MODE
+			For intIndex = FIXED_KEY_INDEX.KEY_INDEX_COMPANY To FIXED_KEY_INDEX.KEY_INDEX_FREE_MODE
 
 				' Each pass rescans the partly replaced text and refreshes m_MatchKey, and the
 				' loop ends once no placeholder is left. Indexes past KEY_INDEX_MEMBER_COUNT match
@@ -272,7 +272,7 @@ Public Class clsFixedKey
 				End If
 
 				strValue = ""
-				Select Case lngBukkenCount
+				Select Case intIndex
 					Case FIXED_KEY_INDEX.KEY_INDEX_COMPANY
 						strKey = FIXED_KEY_COMPANY
 						strValue = cIniString.Config.Company
@@ -333,7 +333,7 @@ Public Class clsFixedKey
 						' is kept for the life of the instance. GetBukkenCount returns "0" on
 						' failure, so a failed query is cached as "0".
 						If m_SouBukken = "" Then
-							strValue = GetBukkenCount(lngBukkenCount)
+							strValue = GetBukkenCount(intIndex)
 							m_SouBukken = strValue
 						Else
 							strValue = m_SouBukken
@@ -341,7 +341,7 @@ Public Class clsFixedKey
 						strKey = FIXED_KEY_ALL_COUNT
 					Case FIXED_KEY_INDEX.KEY_INDEX_OPEN_COUNT
 						If m_AkiBukken = "" Then
-							strValue = GetBukkenCount(lngBukkenCount)
+							strValue = GetBukkenCount(intIndex)
 							m_AkiBukken = strValue
 						Else
 							strValue = m_AkiBukken
@@ -349,7 +349,7 @@ Public Class clsFixedKey
 						strKey = FIXED_KEY_OPEN_COUNT
 					Case FIXED_KEY_INDEX.KEY_INDEX_REACH_COUNT
 						If m_SeiyakuBukken = "" Then
-							strValue = GetBukkenCount(lngBukkenCount)
+							strValue = GetBukkenCount(intIndex)
 							m_SeiyakuBukken = strValue
 						Else
 							strValue = m_SeiyakuBukken
@@ -357,7 +357,7 @@ Public Class clsFixedKey
 						strKey = FIXED_KEY_REACH_COUNT
 					Case FIXED_KEY_INDEX.KEY_INDEX_SYODAN_COUNT
 						If m_SyoudanBukken = "" Then
-							strValue = GetBukkenCount(lngBukkenCount)
+							strValue = GetBukkenCount(intIndex)
 							m_SyoudanBukken = strValue
 						Else
 							strValue = m_SyoudanBukken
@@ -365,7 +365,7 @@ Public Class clsFixedKey
 						strKey = FIXED_KEY_SYODAN_COUNT
 					Case FIXED_KEY_INDEX.KEY_INDEX_HPUP_COUNT
 						If m_HpKoukai = "" Then
-							strValue = GetBukkenCount(lngBukkenCount)
+							strValue = GetBukkenCount(intIndex)
 							m_HpKoukai = strValue
 						Else
 							strValue = m_HpKoukai
@@ -373,7 +373,7 @@ Public Class clsFixedKey
 						strKey = FIXED_KEY_HPUP_COUNT
 					Case FIXED_KEY_INDEX.KEY_INDEX_NONE_HPUP_COUNT
 						If m_HpMiKoukai = "" Then
-							strValue = GetBukkenCount(lngBukkenCount)
+							strValue = GetBukkenCount(intIndex)
 							m_HpMiKoukai = strValue
 						Else
 							strValue = m_HpMiKoukai
@@ -381,7 +381,7 @@ Public Class clsFixedKey
 						strKey = FIXED_KEY_NONE_HPUP_COUNT
 					Case FIXED_KEY_INDEX.KEY_INDEX_NEW_COUNT
 						If m_NewBukken = "" Then
-							strValue = GetBukkenCount(lngBukkenCount)
+							strValue = GetBukkenCount(intIndex)
 							m_NewBukken = strValue
 						Else
 							strValue = m_NewBukken
@@ -389,7 +389,7 @@ Public Class clsFixedKey
 						strKey = FIXED_KEY_NEW_COUNT
 					Case FIXED_KEY_INDEX.KEY_INDEX_MEMBER_COUNT
 						If m_KaiinBukken = "" Then
-							strValue = GetBukkenCount(lngBukkenCount)
+							strValue = GetBukkenCount(intIndex)
 							m_KaiinBukken = strValue
 						Else
 							strValue = m_KaiinBukken
@@ -407,10 +407,10 @@ Public Class clsFixedKey
 				' m_MatchKey holds the keys from the last scan above, taken before that pass's
 				' Replace. It can therefore list a fixed key already replaced, and replacing it
 				' again finds nothing.
-				For lngBukkenCount = 0 To UBound(m_MatchKey)
-					If UBound(m_MatchKey) >= lngBukkenCount Then
-						strKey = m_MatchKey(lngBukkenCount)
-						strValue = GetFixedKeyMast(m_MatchKey(lngBukkenCount), blnPrevInstance)
+				For intIndex = 0 To UBound(m_MatchKey)
+					If UBound(m_MatchKey) >= intIndex Then
+						strKey = m_MatchKey(intIndex)
+						strValue = GetFixedKeyMast(m_MatchKey(intIndex), blnPrevInstance)
 						'「値」が見つかった場合
 						If strValue <> "" Then
 							strRetText = Replace(strRetText, strKey, strValue)
