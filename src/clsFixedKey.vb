@@ -531,13 +531,13 @@ ReplaceKey_Exit:
 								' only cLog, cIniString, cSendData and CustRow. SelectBukkenNo and
 								' the count caches are not copied, and its ReplaceKey runs with
 								' blnPrevInstance False.
-								Using clsFixedKey As New clsFixedKey
+								Using cFixedKey As New clsFixedKey
 									Try
-										clsFixedKey.cLog = cLog
-										clsFixedKey.cIniString = cIniString
-										clsFixedKey.cSendData = cSendData
-										clsFixedKey.CustRow = CustRow
-										rtn_str = clsFixedKey.ReplaceKey(mastRow.Item("固定キー定義").ToString)
+										cFixedKey.cLog = cLog
+										cFixedKey.cIniString = cIniString
+										cFixedKey.cSendData = cSendData
+										cFixedKey.CustRow = CustRow
+										rtn_str = cFixedKey.ReplaceKey(mastRow.Item("固定キー定義").ToString)
 									Catch oExcept As Exception
 										cLog.WriteLog("【GetFixedKeyMast】" + oExcept.Message.ToString)
 									Finally
