@@ -731,17 +731,15 @@ GetFixedKeyMast_Exit:
 
 	'***　元号付きの日付を作成　***
 	Private Function ConvWareki(ByVal arg As Date, ByVal DateStyle As String) As String
-		Dim rtn_str As String = ""
-		Dim strWareki As CultureInfo
+		Dim cultJapan As CultureInfo
 		Dim strDate As String = ""
 
 		' With the Japanese calendar, "gg" is the era name and "yy" the year within that era. Only
 		' the four era names below are shortened to a letter; any other is left as written.
-		strWareki = New CultureInfo("ja-JP", True)
-		strWareki.DateTimeFormat.Calendar = New JapaneseCalendar()
-		rtn_str = arg.ToString(DateStyle, strWareki)
+		cultJapan = New CultureInfo("ja-JP", True)
+		cultJapan.DateTimeFormat.Calendar = New JapaneseCalendar()
+		strDate = arg.ToString(DateStyle, cultJapan)
 
-		strDate = rtn_str
 		strDate = strDate.Replace("大正", "T")
 		strDate = strDate.Replace("明治", "M")
 		strDate = strDate.Replace("昭和", "S")
@@ -834,13 +832,10 @@ GetFixedKeyMast_Exit:
 	End Sub
 
 	Private Function GetLastCustName(ByVal custName As String) As String
-		Dim rtn_str As String
 		Dim ChkStr As String
 		Dim StrPos As Integer
 
-		rtn_str = custName
-
-		ChkStr = rtn_str
+		ChkStr = custName
 
 		If ChkStr <> "" Then
 			' Only a half-width space splits the name: for "A B C" the surname part is "A" and the
@@ -852,18 +847,14 @@ GetFixedKeyMast_Exit:
 			End If
 		End If
 
-		rtn_str = ChkStr
-		GetLastCustName = rtn_str
+		GetLastCustName = ChkStr
 	End Function
 
 	Private Function GetFirstCustName(ByVal custName As String) As String
-		Dim rtn_str As String
 		Dim ChkStr As String
 		Dim StrPos As Integer
 
-		rtn_str = custName
-
-		ChkStr = rtn_str
+		ChkStr = custName
 
 		If ChkStr <> "" Then
 			StrPos = InStr(1, ChkStr, " ", CompareMethod.Text)
@@ -872,8 +863,7 @@ GetFixedKeyMast_Exit:
 			End If
 		End If
 
-		rtn_str = ChkStr
-		GetFirstCustName = rtn_str
+		GetFirstCustName = ChkStr
 	End Function
 
 #Region " IDisposable Support "
