@@ -694,9 +694,9 @@ GetFixedKeyMast_Exit:
 	End Property
 
 	Public Enum STRUCT_TODAY_STYLE
-		STYLE_MMDD		'ＭＭ月ｄｄ日　表記
-		STYLE_YYMMDD	'ｙｙ年ＭＭ月ｄｄ日　表記
-		STYLE_YYYYMMDD	'ｙｙｙｙ年ＭＭ月ｄｄ日　表記
+		STYLE_MMDD		'ＭＭ/ｄｄ　表記
+		STYLE_YYMMDD	'ｙｙ/ＭＭ/ｄｄ　表記
+		STYLE_YYYYMMDD	'ｙｙｙｙ/ＭＭ/ｄｄ　表記
 		JAPAN_MMDD
 		JAPAN_YYMMDD
 		JAPAN_YYYYMMDD
@@ -706,23 +706,23 @@ GetFixedKeyMast_Exit:
 	Public Function GetTodayStyle() As String
 		Dim TodayStr As String = ""
 
-		' Chosen by the numeric config value, not by the TodayStyle property or the
-		' STRUCT_TODAY_STYLE numbering. A value outside 0 to 6 gives an empty string. Format
-		' writes "/" as the current culture's date separator.
+		' Chosen by the config value, numbered as STRUCT_TODAY_STYLE, not by the TodayStyle
+		' property. A value outside 0 to 6 gives an empty string. Format writes "/" as the current
+		' culture's date separator.
 		Select Case cIniString.Config.TodayStyle
-			Case 2		'ｙｙｙｙ/ＭＭ/ｄｄ　表記
+			Case STRUCT_TODAY_STYLE.STYLE_YYYYMMDD		'ｙｙｙｙ/ＭＭ/ｄｄ　表記
 				TodayStr = Format(Now(), "yyyy/MM/dd")
-			Case 1		'ｙｙ/ＭＭ/ｄｄ　表記
+			Case STRUCT_TODAY_STYLE.STYLE_YYMMDD		'ｙｙ/ＭＭ/ｄｄ　表記
 				TodayStr = Format(Now(), "yy/MM/dd")
-			Case 0		'ＭＭ/ｄｄ　表記
+			Case STRUCT_TODAY_STYLE.STYLE_MMDD		'ＭＭ/ｄｄ　表記
 				TodayStr = Format(Now(), "MM/dd")
-			Case 5		'ｙｙｙｙ年ＭＭ月ｄｄ日　表記
+			Case STRUCT_TODAY_STYLE.JAPAN_YYYYMMDD		'ｙｙｙｙ年ＭＭ月ｄｄ日　表記
 				TodayStr = Format(Now(), "yyyy年MM月dd日")
-			Case 4		'ｙｙ年ＭＭ月ｄｄ日　表記
+			Case STRUCT_TODAY_STYLE.JAPAN_YYMMDD		'ｙｙ年ＭＭ月ｄｄ日　表記
 				TodayStr = Format(Now(), "yy年MM月dd日")
-			Case 3		'ＭＭ月ｄｄ日　表記
+			Case STRUCT_TODAY_STYLE.JAPAN_MMDD		'ＭＭ月ｄｄ日　表記
 				TodayStr = Format(Now(), "MM月dd日")
-			Case 6
+			Case STRUCT_TODAY_STYLE.JAPAN_STYLE
 				TodayStr = ConvWareki(Now, "ggyy年MM月dd日")	'元号付きの日付を作成
 		End Select
 
