@@ -313,7 +313,6 @@ Public Class clsMatchingTemplate
 
         Dim TextTemplate As String
         Dim TextParts As String 'メール融合フィールド文字列初期値格納用
-        Dim TextPartsTemp As String 'メール融合フィールド文字列一時格納用
 
         Dim strTemp As String
         Dim strFixed As String
@@ -331,7 +330,6 @@ Public Class clsMatchingTemplate
                 TextTemplate = TextTemplate.Replace(vbCrLf & FIXED_KEY_TITLE & "様向け　物件情報" & vbCrLf, "")
                 '***********************************************
                 TextParts = cHinagata.TextTemplates.Matching_parts
-                TextPartsTemp = ""
             Else
                 'HTMLメールの場合
                 TextTemplate = cHinagata.HtmlTemplates.Matching_c
@@ -344,13 +342,11 @@ Public Class clsMatchingTemplate
                 TextTemplate = TextTemplate.Replace(FIXED_KEY_TITLE & "様向け　物件情報", "")
                 'ここまで**********************************************************************************
                 TextParts = cHinagata.HtmlTemplates.Matching_parts
-                TextPartsTemp = ""
             End If
         Else
             '携帯メールの場合
             TextTemplate = cHinagata.TextTemplates.Matching_ph
             TextParts = cHinagata.TextTemplates.Matching_parts_ph
-            TextPartsTemp = ""
         End If
         '************************************************/
 
@@ -542,8 +538,6 @@ Public Class clsMatchingTemplate
         Dim DtK As DataTable = Nothing
         Dim Dr() As DataRow = Nothing
         Dim MatchKibouHTML As MATCH_KIBOUHTML_STRUCT
-        Dim strTmp1 As String
-        Dim strTmp2 As String
 
         KBreadSet = Nothing
         MatchKibouHTML = Nothing
@@ -690,9 +684,6 @@ Public Class clsMatchingTemplate
                         Case Else
                             MatchKibouHTML.strkai = "---"
                     End Select
-
-                    strTmp1 = ""
-                    strTmp2 = ""
 
                     '希望築年月データ読み込み
                     If MatchKibouHTML.lngSyubetu <> P_PARKING Then
@@ -1185,7 +1176,6 @@ Public Class clsMatchingTemplate
 
         Dim Buf As String = ""
         Dim strFieldRecord As String = ""
-        Dim JoinBefore As String = ""
         Dim strSQL As String = ""
 
 
@@ -1738,7 +1728,6 @@ Public Class clsMatchingTemplate
     Private Function GetBukkenFieldNormalData(Cn As OleDb.OleDbConnection, Key As String, Dr As DataRow) As String
         ' Formats the column named by the key. Empty or unset values become "---". Excluded
         ' fields, and names with no column in Dr's table, return an empty string.
-        Dim DtKakaku As DataTable = Nothing
         Dim strFIELD_NAME As String = ""
         Dim RetText As String = ""
 
