@@ -472,7 +472,7 @@ ReplaceKey_Exit:
 				End If
 			End With
 		Catch oExcept As Exception
-			cLog.WriteLog("【GetFixedKeyFromText】" + oExcept.Message.ToString)
+			cLog.WriteLog("【GetFixedKeyFromText】" + oExcept.Message)
 			' The error is logged and rethrown, so cLog must be set before any replace call.
 			Throw
 		Finally
@@ -539,7 +539,7 @@ ReplaceKey_Exit:
 										cFixedKey.CustRow = CustRow
 										rtn_str = cFixedKey.ReplaceKey(mastRow.Item("固定キー定義").ToString)
 									Catch oExcept As Exception
-										cLog.WriteLog("【GetFixedKeyMast】" + oExcept.Message.ToString)
+										cLog.WriteLog("【GetFixedKeyMast】" + oExcept.Message)
 									Finally
 									End Try
 								End Using
@@ -553,7 +553,7 @@ ReplaceKey_Exit:
 GetFixedKeyMast_Exit:
 			RetVal = rtn_str
 		Catch oExcept As Exception
-			cLog.WriteLog("【GetFixedKeyMast】" + oExcept.Message.ToString)
+			cLog.WriteLog("【GetFixedKeyMast】" + oExcept.Message)
 			RetVal = ""
 		Finally
 			If Not dbCon Is Nothing Then
@@ -591,7 +591,7 @@ GetFixedKeyMast_Exit:
 			End If
 			RetVal = rtn_str
 		Catch oExcept As Exception
-			cLog.WriteLog("【GetCountFromFixedKey】" + oExcept.Message.ToString)
+			cLog.WriteLog("【GetCountFromFixedKey】" + oExcept.Message)
 			RetVal = ""
 		Finally
 			If Not dbCon Is Nothing Then
@@ -623,7 +623,7 @@ GetFixedKeyMast_Exit:
 				Return 0
 			End If
 		Catch oExcept As Exception
-			cLog.WriteLog("【GetBukkenSearchData】" + oExcept.Message.ToString)
+			cLog.WriteLog("【GetBukkenSearchData】" + oExcept.Message)
 			Return 0
 		Finally
 			If Not dbCon Is Nothing Then
@@ -802,7 +802,7 @@ GetFixedKeyMast_Exit:
 				RetVal = "0"
 			End If
 		Catch oExcept As Exception
-			cLog.WriteLog("【GetBukkenCount】" + oExcept.Message.ToString)
+			cLog.WriteLog("【GetBukkenCount】" + oExcept.Message)
 			RetVal = "0"
 		Finally
 			If Not dbCon Is Nothing Then

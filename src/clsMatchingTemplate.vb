@@ -548,7 +548,7 @@ Public Class clsMatchingTemplate
             DBCn = clsDB.OpenDB(False)
             DtK = clsDB.GetData(DBCn, "顧客希望管理" & cIniString.SelectNumString & " WHERE 顧客番号=" & CLng(CustRow.Item("顧客番号").ToString) & " AND 希望番号=" & cIniString.Config.CustHopeNum)
         Catch ex As Exception
-            cLog.WriteLog("【KBreadSet】" & ex.Message.ToString)
+            cLog.WriteLog("【KBreadSet】" & ex.Message)
             Return Nothing
         Finally
             If DBCn IsNot Nothing Then
@@ -747,7 +747,7 @@ Public Class clsMatchingTemplate
             ' structure is returned.
             Return MatchKibouHTML
         Catch ex As Exception
-            cLog.WriteLog("【KBreadSet】" & ex.Message.ToString)
+            cLog.WriteLog("【KBreadSet】" & ex.Message)
             ' Errors raised while formatting are logged and then passed to the caller, unlike
             ' database errors, which return Nothing.
             Throw
@@ -1010,7 +1010,7 @@ Public Class clsMatchingTemplate
 
             End If
         Catch ex As Exception
-            cLog.WriteLog("【ConvKibouCodeToString】" & ex.Message.ToString)
+            cLog.WriteLog("【ConvKibouCodeToString】" & ex.Message)
             Return ""
         Finally
             If DBCn IsNot Nothing Then
@@ -1050,7 +1050,7 @@ Public Class clsMatchingTemplate
                 Return ""
             End If
         Catch ex As Exception
-            cLog.WriteLog("【ConvKibouCodeToString】" & ex.Message.ToString)
+            cLog.WriteLog("【ConvKibouCodeToString】" & ex.Message)
             Return ""
         Finally
             If Not DtK Is Nothing Then
@@ -1113,7 +1113,7 @@ Public Class clsMatchingTemplate
                 End If
             End With
         Catch ex As Exception
-            cLog.WriteLog("【GetFixedKeyFromText】" & ex.Message.ToString)
+            cLog.WriteLog("【GetFixedKeyFromText】" & ex.Message)
             Throw
         Finally
             re = Nothing
@@ -1223,7 +1223,7 @@ Public Class clsMatchingTemplate
         Catch ex As Exception
             ' A failure here, including a non-numeric BukkenNo rejected by CLng, leaves DtE as
             ' Nothing. The block below then returns the parts text unfilled.
-            cLog.WriteLog("【GetBukkenFieldData】" & ex.Message.ToString)
+            cLog.WriteLog("【GetBukkenFieldData】" & ex.Message)
             If DBCn IsNot Nothing Then
                 clsDB.CloseDB(DBCn)
             End If
@@ -1272,7 +1272,7 @@ Public Class clsMatchingTemplate
             Buf = ReplaceDeadFixedKey(Buf)
             Return Buf
         Catch ex As Exception
-            cLog.WriteLog("【GetBukkenFieldData】" & ex.Message.ToString)
+            cLog.WriteLog("【GetBukkenFieldData】" & ex.Message)
             Throw
         Finally
             If DBCn IsNot Nothing Then
@@ -1527,8 +1527,8 @@ Public Class clsMatchingTemplate
                         ' Takes characters 6–7, the month in yyyy/MM/dd. The last two characters,
                         ' the day, choose 上旬, 中旬 or 下旬. The result is the era year followed by
                         ' month, 月 and the season.
-                        strYear = strMonth.ToString.Substring(5, 2)
-                        strSeason = DaysGetSeason(strMonth.ToString.Substring(strMonth.Length - 2, 2))
+                        strYear = strMonth.Substring(5, 2)
+                        strSeason = DaysGetSeason(strMonth.Substring(strMonth.Length - 2, 2))
                         strnext = ConvWareki(CDate(strMonth)) & strYear & "月" & strSeason
                     End If
                 End If
@@ -1638,13 +1638,13 @@ Public Class clsMatchingTemplate
                 End If
 
             Case "[[ %築年数% ]]"
-                strGet = IIf(dr.Item("西暦築年月").ToString & "" <> "" And ConvChikunen(dr.Item("西暦築年月").ToString, "", "") <> "", ConvChikunen(dr.Item("西暦築年月").ToString, "", ""), "---").ToString
+                strGet = IIf(dr.Item("西暦築年月").ToString <> "" And ConvChikunen(dr.Item("西暦築年月").ToString, "", "") <> "", ConvChikunen(dr.Item("西暦築年月").ToString, "", ""), "---").ToString
             Case "[[ %和暦築年月(築年数)% ]]"
-                strGet = TikuDateKanjiConv(dr.Item("和暦築年月").ToString & "").ToString
+                strGet = TikuDateKanjiConv(dr.Item("和暦築年月").ToString).ToString
                 strGet = IIf(strGet <> "", strGet, "---").ToString
-                strGet = IIf(strGet <> "---" And dr.Item("西暦築年月").ToString & "" <> "", strGet & ConvChikunen(dr.Item("西暦築年月").ToString, " ( ", " )"), strGet).ToString
+                strGet = IIf(strGet <> "---" And dr.Item("西暦築年月").ToString <> "", strGet & ConvChikunen(dr.Item("西暦築年月").ToString, " ( ", " )"), strGet).ToString
             Case "[[ %西暦築年月(築年数)% ]]"
-                strGet = dr.Item("西暦築年月").ToString & ""
+                strGet = dr.Item("西暦築年月").ToString
                 If strGet <> "" Then
                     ' A 7-character value ending in 00 has no month, so only the first four
                     ' characters plus 年 are shown.
@@ -1662,12 +1662,12 @@ Public Class clsMatchingTemplate
                 Else
                     ' Reached only when the column is empty. TikuDateKanjiConv then returns the
                     ' configured no-input text or "---".
-                    strGet = TikuDateKanjiConv(dr.Item("西暦築年月").ToString & "")
+                    strGet = TikuDateKanjiConv(dr.Item("西暦築年月").ToString)
                     If strGet = "" Then strGet = "---"
                 End If
             Case "[[ %YoutubeURL% ]]"
                 'Youtube URL文字取得
-                strGet = dr.Item("YoutubeID").ToString & ""
+                strGet = dr.Item("YoutubeID").ToString
                 If strGet <> "" Then
                     strGet = "https://www.youtube.com/watch?v=" & dr.Item("YoutubeID").ToString
                 Else
@@ -2113,7 +2113,7 @@ Public Class clsMatchingTemplate
 
             Return retString
         Catch ex As Exception
-            cLog.WriteLog("【GetbeforeKakaku】" & ex.Message.ToString)
+            cLog.WriteLog("【GetbeforeKakaku】" & ex.Message)
             Return "---"
         Finally
             If Dtkakaku IsNot Nothing Then
@@ -2347,7 +2347,7 @@ Public Class clsMatchingTemplate
 
             Return tmp
         Catch ex As Exception
-            cLog.WriteLog("【KBreadSet】" & ex.Message.ToString)
+            cLog.WriteLog("【KBreadSet】" & ex.Message)
             Return vValue.ToString
         End Try
     End Function
@@ -2707,7 +2707,7 @@ Public Class clsMatchingTemplate
         If IsDate(strSeireki) Then
             ' Whole years are floored from the month count. For example, 30 months gives 築2年 and
             ' 11 months gives 築1年未満. A future date gives 未完成.
-            intMonthDiff = DateDiff("m", CDate(strSeireki & ""), Today)
+            intMonthDiff = DateDiff("m", CDate(strSeireki), Today)
 
             If intMonthDiff < 0 Then
                 '未来(未完成)
@@ -2791,7 +2791,7 @@ Public Class clsMatchingTemplate
 
             GetTouPageURL = FlString
         Catch ex As Exception
-            cLog.WriteLog("【GetTouPageURL】" & ex.Message.ToString)
+            cLog.WriteLog("【GetTouPageURL】" & ex.Message)
             Return String.Empty
         Finally
             If DtTou IsNot Nothing Then
