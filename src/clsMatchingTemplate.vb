@@ -1335,12 +1335,12 @@ Public Class clsMatchingTemplate
                                         ' every other 種別 uses dat.html. For example, number 12345
                                         ' with 種別 0 and option 0 gives Syousai &
                                         ' "syousai/2/12345ssi.html".
-                                        strGet = cIniString.Config.Syousai & "mail/syousai/" & PublishFileName & "/" & dr.Item("物件番号").ToString & IIf(CInt(dr.Item("種別")) = 0, "ssi.html", "dat.html").ToString
+                                        strGet = cIniString.Config.Syousai & "mail/syousai/" & PublishFileName & "/" & dr.Item("物件番号").ToString & IIf(CInt(dr.Item("種別")) = S_KYOJUU, "ssi.html", "dat.html").ToString
                                     ElseIf CInt(dr.Item("公開オプション")) = 2 Then
                                         '会員限定公開物件
-                                        strGet = cIniString.Config.Syousai & "kaiin/syousai/" & PublishFileName & "/" & dr.Item("物件番号").ToString & IIf(CInt(dr.Item("種別")) = 0, "ssi.html", "dat.html").ToString
+                                        strGet = cIniString.Config.Syousai & "kaiin/syousai/" & PublishFileName & "/" & dr.Item("物件番号").ToString & IIf(CInt(dr.Item("種別")) = S_KYOJUU, "ssi.html", "dat.html").ToString
                                     Else
-                                        strGet = cIniString.Config.Syousai & "syousai/" & PublishFileName & "/" & dr.Item("物件番号").ToString & IIf(CInt(dr.Item("種別")) = 0, "ssi.html", "dat.html").ToString
+                                        strGet = cIniString.Config.Syousai & "syousai/" & PublishFileName & "/" & dr.Item("物件番号").ToString & IIf(CInt(dr.Item("種別")) = S_KYOJUU, "ssi.html", "dat.html").ToString
                                     End If
                                 ' A mobile link needs Cellular set to 1. A 公開オプション 2 listing
                                 ' additionally needs PhDescriptionPageMake set to 0.
@@ -1370,12 +1370,12 @@ Public Class clsMatchingTemplate
 
                             '会員公開物件
                             If CInt(dr.Item("公開オプション")) = 1 Then
-                                strGet = "<TD" & " align=" & """" & "middle" & """" & ">" & "<FONT" & " size=" & """" & "2" & """" & ">" & "<A" & " href=" & cIniString.Config.Syousai & "mail/syousai/" & PublishFileName & "/" & dr.Item("物件番号").ToString & IIf(CInt(dr.Item("種別")) = 0, "ssi.html", "dat.html").ToString & " target=" & """" & "_blank" & """" & ">" & "詳細" & "</A></FONT></TD>"
+                                strGet = "<TD" & " align=" & """" & "middle" & """" & ">" & "<FONT" & " size=" & """" & "2" & """" & ">" & "<A" & " href=" & cIniString.Config.Syousai & "mail/syousai/" & PublishFileName & "/" & dr.Item("物件番号").ToString & IIf(CInt(dr.Item("種別")) = S_KYOJUU, "ssi.html", "dat.html").ToString & " target=" & """" & "_blank" & """" & ">" & "詳細" & "</A></FONT></TD>"
                             ElseIf CInt(dr.Item("公開オプション")) = 2 Then
                                 '会員限定公開物件
-                                strGet = "<TD" & " align=" & """" & "middle" & """" & ">" & "<FONT" & " size=" & """" & "2" & """" & ">" & "<A" & " href=" & cIniString.Config.Syousai & "kaiin/syousai/" & PublishFileName & "/" & dr.Item("物件番号").ToString & IIf(CInt(dr.Item("種別")) = 0, "ssi.html", "dat.html").ToString & " target=" & """" & "_blank" & """" & ">" & "詳細" & "</A></FONT></TD>"
+                                strGet = "<TD" & " align=" & """" & "middle" & """" & ">" & "<FONT" & " size=" & """" & "2" & """" & ">" & "<A" & " href=" & cIniString.Config.Syousai & "kaiin/syousai/" & PublishFileName & "/" & dr.Item("物件番号").ToString & IIf(CInt(dr.Item("種別")) = S_KYOJUU, "ssi.html", "dat.html").ToString & " target=" & """" & "_blank" & """" & ">" & "詳細" & "</A></FONT></TD>"
                             Else
-                                strGet = "<TD" & " align=" & """" & "middle" & """" & ">" & "<FONT" & " size=" & """" & "2" & """" & ">" & "<A" & " href=" & cIniString.Config.Syousai & "syousai/" & PublishFileName & "/" & dr.Item("物件番号").ToString & IIf(CInt(dr.Item("種別")) = 0, "ssi.html", "dat.html").ToString & " target=" & """" & "_blank" & """" & ">" & "詳細" & "</A></FONT></TD>"
+                                strGet = "<TD" & " align=" & """" & "middle" & """" & ">" & "<FONT" & " size=" & """" & "2" & """" & ">" & "<A" & " href=" & cIniString.Config.Syousai & "syousai/" & PublishFileName & "/" & dr.Item("物件番号").ToString & IIf(CInt(dr.Item("種別")) = S_KYOJUU, "ssi.html", "dat.html").ToString & " target=" & """" & "_blank" & """" & ">" & "詳細" & "</A></FONT></TD>"
                             End If
                         Else
                             ' HTML mail always returns a cell, using a full-width space when there
@@ -1891,7 +1891,7 @@ Public Class clsMatchingTemplate
 
             Case "坪賃料"
                 ' 種別 0 never shows a per-坪 rent.
-                If Val(dr.Item("種別")) = 0 Then
+                If Val(dr.Item("種別")) = S_KYOJUU Then
                     RetText = "---"
                 Else
                     'Mod 20070717
