@@ -1297,15 +1297,15 @@ Public Class clsMatchingTemplate
         Dim Buf As String = ""
         Dim strGet As String = ""
 
-        Dim ekiburl As String
+        Dim strNearFacility As String
         Dim strTraffic As String
         Dim lngTime As Integer
-        Dim strnext As String
-        Dim strMonth As String
+        Dim strDelivery As String
+        Dim strYearMonth As String
         Dim strSeason As String
-        Dim strYear As String
+        Dim strMonth As String
 
-        Dim parkingNo As String
+        Dim strRestriction As String
 
 
 
@@ -1480,12 +1480,12 @@ Public Class clsMatchingTemplate
             Case FIXED_KEY_NEARFACILITIES
                 ' Combines stop name, means and time, then the distance. For example, stop 駅前,
                 ' means 徒歩, 5 minutes and 300 gives "駅前より徒歩５分 300m".
-                ekiburl = Trim(dr.Item("バス停名").ToString)
+                strNearFacility = Trim(dr.Item("バス停名").ToString)
                 strTraffic = Trim(dr.Item("バス停手段").ToString)
                 lngTime = Val(dr.Item("バス停時間").ToString)
 
-                If (ekiburl <> "") And (strTraffic <> "") And (lngTime > 0) Then
-                    ekiburl = ekiburl & IIf(ekiburl <> "", "より", "").ToString
+                If (strNearFacility <> "") And (strTraffic <> "") And (lngTime > 0) Then
+                    strNearFacility = strNearFacility & IIf(strNearFacility <> "", "より", "").ToString
                     ' StrConv with Wide turns the minutes into full-width digits. If the name, the
                     ' means or a positive time is missing, only the name is kept.
                     strTraffic = strTraffic & StrConv(lngTime, VbStrConv.Wide, 0) & "分"
@@ -1493,12 +1493,12 @@ Public Class clsMatchingTemplate
                     strTraffic = ""
                 End If
 
-                ekiburl = ekiburl & strTraffic
+                strNearFacility = strNearFacility & strTraffic
 
-                If Not ekiburl = "" And CInt(dr.Item("最寄施設距離").ToString) > 0 Then
-                    ekiburl = ekiburl & " " & Trim(dr.Item("最寄施設距離").ToString) & "m"
+                If Not strNearFacility = "" And CInt(dr.Item("最寄施設距離").ToString) > 0 Then
+                    strNearFacility = strNearFacility & " " & Trim(dr.Item("最寄施設距離").ToString) & "m"
                 End If
-                strGet = IIf(ekiburl = "", "---", ekiburl).ToString
+                strGet = IIf(strNearFacility = "", "---", strNearFacility).ToString
 
             Case FIXED_KEY_ADDRESS
                 strGet = IIf(dr.Item("住所1").ToString & dr.Item("住所2").ToString <> "", dr.Item("住所1").ToString & dr.Item("住所2").ToString, "---").ToString
@@ -1515,46 +1515,46 @@ Public Class clsMatchingTemplate
 
                 ' 引渡年月 is used only when 引渡時期 is blank or 期日指定. Any other 引渡時期 text is shown as
                 ' stored.
-                strnext = Trim(dr.Item("引渡時期").ToString)
-                strMonth = Trim(dr.Item("引渡年月").ToString)
+                strDelivery = Trim(dr.Item("引渡時期").ToString)
+                strYearMonth = Trim(dr.Item("引渡年月").ToString)
 
-                If (strnext = "" Or strnext = "期日指定") And strMonth <> "" Then
+                If (strDelivery = "" Or strDelivery = "期日指定") And strYearMonth <> "" Then
                     ' Both sides are zero-padded yyyy/MM/dd strings, so string order matches date
                     ' order. A date that is today is not treated as past.
-                    If Format(Now(), "yyyy/MM/dd") > Format(CDate(strMonth), "yyyy/MM/dd") Then
-                        strnext = "即時"
+                    If Format(Now(), "yyyy/MM/dd") > Format(CDate(strYearMonth), "yyyy/MM/dd") Then
+                        strDelivery = "即時"
                     Else
                         ' Takes characters 6–7, the month in yyyy/MM/dd. The last two characters,
                         ' the day, choose 上旬, 中旬 or 下旬. The result is the era year followed by
                         ' month, 月 and the season.
-                        strYear = strMonth.Substring(5, 2)
-                        strSeason = DaysGetSeason(strMonth.Substring(strMonth.Length - 2, 2))
-                        strnext = ConvWareki(CDate(strMonth)) & strYear & "月" & strSeason
+                        strMonth = strYearMonth.Substring(5, 2)
+                        strSeason = DaysGetSeason(strYearMonth.Substring(strYearMonth.Length - 2, 2))
+                        strDelivery = ConvWareki(CDate(strYearMonth)) & strMonth & "月" & strSeason
                     End If
                 End If
 
-                strGet = IIf(strnext = "", "---", strnext).ToString
+                strGet = IIf(strDelivery = "", "---", strDelivery).ToString
 
                 '車両制限設定
             Case FIXED_KEY_VEHICLE_RESTRICTION
-                parkingNo = ""
+                strRestriction = ""
                 If Val(dr.Item("車長").ToString) > 0 Then
-                    parkingNo = parkingNo & "車長 " & Val(dr.Item("車長").ToString) & "cm"
+                    strRestriction = strRestriction & "車長 " & Val(dr.Item("車長").ToString) & "cm"
                 End If
                 If Val(dr.Item("車幅").ToString) > 0 Then
-                    parkingNo = parkingNo & IIf(parkingNo <> "", " ", "").ToString
-                    parkingNo = parkingNo & "車幅 " & Val(dr.Item("車幅").ToString) & "cm"
+                    strRestriction = strRestriction & IIf(strRestriction <> "", " ", "").ToString
+                    strRestriction = strRestriction & "車幅 " & Val(dr.Item("車幅").ToString) & "cm"
                 End If
                 If Val(dr.Item("車高").ToString) > 0 Then
-                    parkingNo = parkingNo & IIf(parkingNo <> "", " ", "").ToString
-                    parkingNo = parkingNo & "車高 " & Val(dr.Item("車高").ToString) & "cm"
+                    strRestriction = strRestriction & IIf(strRestriction <> "", " ", "").ToString
+                    strRestriction = strRestriction & "車高 " & Val(dr.Item("車高").ToString) & "cm"
                 End If
                 If Val(dr.Item("重量").ToString) > 0 Then
-                    parkingNo = parkingNo & IIf(parkingNo <> "", " ", "").ToString
-                    parkingNo = parkingNo & "重量 " & Val(dr.Item("重量").ToString) & "ｔ"
+                    strRestriction = strRestriction & IIf(strRestriction <> "", " ", "").ToString
+                    strRestriction = strRestriction & "重量 " & Val(dr.Item("重量").ToString) & "ｔ"
                 End If
 
-                strGet = IIf(parkingNo = "", "---", parkingNo).ToString
+                strGet = IIf(strRestriction = "", "---", strRestriction).ToString
 
             Case FIXED_KEY_PARTS_FONT_COLOR
                 'HTML向け
